@@ -4,9 +4,10 @@
 set -e
 cd "$(dirname "$0")"
 site="$PWD/src"
-dpkg -s mono-devel mono-fastcgi-server4 nginx-light postgresql llvm curl >/dev/null 2>&1 || {
+packages="mono-devel mono-fastcgi-server4 nginx-light postgresql llvm curl"
+dpkg -s $packages >/dev/null 2>&1 || {
     apt-get update
-    DEBIAN_FRONTEND=noninteractive apt-get install -y mono-devel mono-fastcgi-server4 nginx-light postgresql llvm curl
+    DEBIAN_FRONTEND=noninteractive apt-get install -y $packages
 }
 dotnet build src
 

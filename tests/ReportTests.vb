@@ -12,24 +12,20 @@ Public Class ReportTests
                 "INSERT INTO Hospital (HospitalName, Address, Phone, HospitalDecimal) VALUES ('Test Hospital', '1 Main Road', '555 0100', 2)")
     End Sub
 
-    Private Shared Sub Execute(ByVal sql As String)
+    ' Runs the SQL with the values as its parameters @p0, @p1 and so on.
+    Private Shared Sub Execute(ByVal sql As String, ByVal ParamArray values() As Object)
         Using connection As New NpgsqlConnection(Database)
             connection.Open()
-            Call New NpgsqlCommand(sql, connection).ExecuteNonQuery()
+            Dim command As New NpgsqlCommand(sql, connection)
+            For i As Integer = 0 To values.Length - 1
+                command.Parameters.AddWithValue("p" & i, values(i))
+            Next
+            command.ExecuteNonQuery()
         End Using
     End Sub
 
     Private Shared Sub AddBill(ByVal billNo As String, ByVal phCode As String, ByVal head As String, ByVal billDate As Date, ByVal cancelledDate As Date?)
-        Using connection As New NpgsqlConnection(Database)
-            connection.Open()
-            Dim command As New NpgsqlCommand("INSERT INTO PharmacyBill VALUES (@BillNo, @PHCode, @Head, 'OP', 'P' || @BillNo, @BillDate, 12.5, true, @CancelledDate, 'clerk')", connection)
-            command.Parameters.AddWithValue("BillNo", billNo)
-            command.Parameters.AddWithValue("PHCode", phCode)
-            command.Parameters.AddWithValue("Head", head)
-            command.Parameters.AddWithValue("BillDate", billDate)
-            command.Parameters.AddWithValue("CancelledDate", If(cancelledDate, CObj(DBNull.Value)))
-            command.ExecuteNonQuery()
-        End Using
+        Execute("INSERT INTO PharmacyBill VALUES (@p0, @p1, @p2, 'OP', 'P' || @p0, @p3, 12.5, true, @p4, 'clerk')", billNo, phCode, head, billDate, If(cancelledDate, CObj(DBNull.Value)))
     End Sub
 
     ' Signs in as ADMIN USER of pharmacy T1 and follows the way back to the report.
