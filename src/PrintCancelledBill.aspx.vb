@@ -82,9 +82,7 @@ Partial Class Pharmacy_PrintCancelledBill
             htmlData = htmlData.Replace("[ToDate]", Server.HtmlEncode(Request("tdate")))
             htmlData = htmlData.Replace("[PrintedDate]", printdate)
             ' Proper case turns "ADMIN USER" into "Admin User".
-            htmlData = htmlData.Replace("[UserName]", StrConv(Session("UserName"), VbStrConv.ProperCase))
-            ' If CancelledBills fails it returns Nothing, and Replace then just removes the [data]
-            ' placeholder.
+            htmlData = htmlData.Replace("[UserName]", Server.HtmlEncode(StrConv(Session("UserName"), VbStrConv.ProperCase)))
             htmlData = htmlData.Replace("[data]", CancelledBills(frmVal, toVal))
             PrintAreaDiv.InnerHtml = htmlData
         Catch ex As Exception
@@ -125,7 +123,7 @@ Partial Class Pharmacy_PrintCancelledBill
                 findinghtmlcontent.AppendLine("<th width='10%' style='text-align:left; text-align:right'>Amount</th></tr></thead>")
                 'bind head
                 For Each objheadR As DataRow In dtHead.Rows
-                    findinghtmlcontent.AppendLine("<tr><td style='font-size:14px;  text-decoration: underline; font-weight:bold' colspan='7'>Type:" + StrConv(objheadR("Head"), VbStrConv.ProperCase) + "</td></tr>")
+                    findinghtmlcontent.AppendLine("<tr><td style='font-size:14px;  text-decoration: underline; font-weight:bold' colspan='7'>Type:" + Server.HtmlEncode(StrConv(objheadR("Head"), VbStrConv.ProperCase)) + "</td></tr>")
                     'Bind data based on head
                     For Each objBillDtls As DataRow In dtCanBill.Rows
                         If objBillDtls("Head") = objheadR("Head") Then
@@ -134,15 +132,15 @@ Partial Class Pharmacy_PrintCancelledBill
                             ' bills, the next type starts at 4.
                             count = count + 1
                             findinghtmlcontent.AppendLine(" <td style='width:2%; padding-left:1%'>" & count & "</td>")
-                            findinghtmlcontent.AppendLine(" <td style='width: 10%; padding-left:1%'>" & objBillDtls("Bill#") & "</td>")
-                            findinghtmlcontent.AppendLine(" <td style='width: 10%; padding-left:1%'>" & objBillDtls("Type") & "</td>")
-                            findinghtmlcontent.AppendLine(" <td style='width: 10%; padding-left:1%'>" & objBillDtls("Patient#") & "</td>")
+                            findinghtmlcontent.AppendLine(" <td style='width: 10%; padding-left:1%'>" & HttpUtility.HtmlEncode(objBillDtls("Bill#")) & "</td>")
+                            findinghtmlcontent.AppendLine(" <td style='width: 10%; padding-left:1%'>" & HttpUtility.HtmlEncode(objBillDtls("Type")) & "</td>")
+                            findinghtmlcontent.AppendLine(" <td style='width: 10%; padding-left:1%'>" & HttpUtility.HtmlEncode(objBillDtls("Patient#")) & "</td>")
                             If objBillDtls("Date") = "00/00/0000" Then
                                 findinghtmlcontent.AppendLine(" <td style='width: 10%; padding-left:1%'>00/00/0000</td>")
                             Else
                                 findinghtmlcontent.AppendLine(" <td style='width: 10%; padding-left:1%'>" & objBillDtls("Date") & "</td>")
                             End If
-                            findinghtmlcontent.AppendLine(" <td style='width: 10%; padding-left:1%'>" & objBillDtls("User") & "</td>")
+                            findinghtmlcontent.AppendLine(" <td style='width: 10%; padding-left:1%'>" & HttpUtility.HtmlEncode(objBillDtls("User")) & "</td>")
                             findinghtmlcontent.AppendLine(" <td style='width: 10%; text-align:right'>" & objBillDtls("Amount") & "</td>")
                         End If
                     Next
@@ -156,6 +154,7 @@ Partial Class Pharmacy_PrintCancelledBill
             Return findinghtmlcontent.ToString
         Catch ex As Exception
             _genFun.AddToLogFile("Method : " + Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
+            Return "<div align='center' style='font-weight:bold; font-size:18px; padding:20px'>Cancelled Bills could not be read</div>"
         End Try
     End Function
 

@@ -28,9 +28,9 @@ Public Class ReportTests
         Execute("INSERT INTO PharmacyBill VALUES (@p0, @p1, @p2, 'OP', 'P' || @p0, @p3, 12.5, true, @p4, 'clerk')", billNo, phCode, head, billDate, If(cancelledDate, CObj(DBNull.Value)))
     End Sub
 
-    ' Signs in as ADMIN USER of pharmacy T1 and follows the way back to the report.
-    Private Shared Function Report(ByVal query As String) As String
-        Dim form As New FormUrlEncodedContent(New Dictionary(Of String, String) From {{"UserName", "ADMIN USER"}, {"PHCode", "T1"}})
+    ' Signs in as the user of pharmacy T1 and follows the way back to the report.
+    Private Shared Function Report(ByVal query As String, Optional ByVal userName As String = "ADMIN USER") As String
+        Dim form As New FormUrlEncodedContent(New Dictionary(Of String, String) From {{"UserName", userName}, {"PHCode", "T1"}})
         Dim back As String = Uri.EscapeDataString("/Pharmacy/PrintCancelledBill.aspx?" & query)
         Return New HttpClient().PostAsync(Site & "/Login.aspx?ReturnUrl=" & back, form).Result.Content.ReadAsStringAsync().Result
     End Function
@@ -97,5 +97,13 @@ Public Class ReportTests
         Assert.Contains("<meta name=""page"" content=""p&quot;&amp;1"" />", page)
         Assert.Contains("From: f&quot;&amp;2", page)
         Assert.Contains("To: t&quot;&amp;3", page)
+    End Sub
+
+    <Fact>
+    Public Sub StoredValuesAreWrittenHtmlEncoded()
+        Execute("INSERT INTO PharmacyBill VALUES ('TB<1>', 'T1', 'CASH & CARRY', 'OP', 'P<1>', '2026-11-07', 1, true, '2026-11-08', 'R&D')")
+        Dim page As String = Text(Report("fdate=01/11/2026&tdate=30/11/2026", "LAB & STORE"))
+        Assert.Contains("by Lab &amp; Store", page)
+        Assert.Contains("Type:Cash &amp; Carry 1 TB&lt;1&gt; OP P&lt;1&gt; 08/11/2026 R&amp;D 1.00", page)
     End Sub
 End Class
