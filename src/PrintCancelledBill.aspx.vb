@@ -13,14 +13,14 @@ Partial Class Pharmacy_PrintCancelledBill
     Dim _genFun As New GenFunction
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
-            Dim hospitals As New HospitalDto
+            Dim hospitaldtls As New HospitalDto
             Dim method As New HospitalBLL
             Dim gen As New GenFunction
             Dim criteria As New Criteria
             ' Takes the first hospital record only. If Retrieve returns none, the index throws and
             ' the Catch below logs it, so no report is built.
-            hospitals = method.Retrieve(criteria)(0)
-            decimalCount = hospitals.HospitalDecimal
+            hospitaldtls = method.Retrieve(criteria)(0)
+            decimalCount = hospitaldtls.HospitalDecimal
             ' The report is built only on the first request; postbacks leave the print area as it
             ' was.
             If Not IsPostBack Then
@@ -32,9 +32,8 @@ Partial Class Pharmacy_PrintCancelledBill
                 gen.ConvertToDate(Request("tdate"), toVal, "dd/MM/yyyy")
                 PrintCancelledBill(frmVal, toVal)
             End If
-            Dim genFun As New GenFunction
             ' Runs on every request, including postbacks.
-            genFun.CheckSession()
+            gen.CheckSession()
         Catch ex As Exception
             ' Exceptions are logged and swallowed, so the page still renders, possibly without the
             ' print area.
@@ -46,21 +45,9 @@ Partial Class Pharmacy_PrintCancelledBill
     ''' </summary>
     Private Sub PrintCancelledBill(ByVal frmVal As Date, ByVal toVal As Date)
         Dim htmlData As String = ""
-        Dim hospitaldtls As New HospitalDto
-        Dim hospetal As New HospitalBLL
-        Dim criteria As New Criteria
-        Dim findinghtmlcontent As New Text.StringBuilder()
         Dim objstr As IO.StreamReader
-        Dim method As New PharmacyBLL
-        Dim _gen As New GenFunction
 
-        findinghtmlcontent.Append("")
         Try
-            Dim _fromDate As Date = Nothing
-            _gen.ConvertToDate(Request("fdate"), _fromDate, "dd/MM/yyyy")
-            Dim _toDate As Date = Nothing
-            _gen.ConvertToDate(Request("tdate"), _toDate, "dd/MM/yyyy")
-
             spTitle.InnerText = ""
 
             'get the template cal the find and replace function text builder for attch the print area
@@ -96,12 +83,9 @@ Partial Class Pharmacy_PrintCancelledBill
     Public Function CancelledBills(ByVal frmVal As Date, ByVal toVal As Date) As String
         Dim dtCanBill As New DataTable()
         Dim dtHead As New DataTable()
-        Dim itemName As String = ""
         Dim findinghtmlcontent As New Text.StringBuilder()
         Dim method As New PharmacyBLL
-        Dim _gen As New GenFunction
         Dim count As Integer = 0
-        Dim htmlData As String = ""
         Try
             ' The PHCode session value is passed as both the first and the last argument.
             dtCanBill = method.GetCancelledBill(Session("PHCode"), frmVal, toVal, Session("PHCode"))
