@@ -161,9 +161,9 @@ Namespace ASP
             Dim div As New HtmlGenericControl("div")
             PrintAreaDiv = div
             div.ID = "PrintAreaDiv"
-            ' The whitespace child is replaced when the code-behind sets InnerHtml.
             CType(div, IAttributeAccessor).SetAttribute("style", "display:block; width:100%")
             Dim parser As IParserAccessor = div
+            ' The whitespace child is replaced when the code-behind sets InnerHtml.
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & "            "))
             Return div
         End Function
